@@ -335,7 +335,7 @@ Partial Public Class V_Style
 
         deathTick()
 
-        If Now.Subtract(timer200ms).Milliseconds > 200 Then
+        If Now.Subtract(timer200ms).TotalMilliseconds > 200 Then
             timer200ms = Now
             playerWithParachute = Player.Character.Weapons(Weapon.Parachute).Ammo > 0
             If Player.Character.isShooting Then timeSinceLastShot = Now

@@ -1,0 +1,128 @@
+' Runs the script V_Style in the stand-in host (stubs/GTA), as the game would, reading one command a line
+' from standard input:
+'   frames N            run N frames (Tick, then PerFrameDrawing)
+'   hold KEY            hold a key or control: a Keys name, a GameKey name, a number, or a name of the
+'   release KEY         script's pad enums XboxDpad / XboxAnalog / XboxButton
+'   mouse DX DY         mouse movement over the next frame
+'   console TEXT        a line typed in the game's console
+'   health N · armor N · wanted N · pos X Y Z · velocity X Y Z     set on the player (pos: on his vehicle
+'                       when he sits in one)
+'   episode N           the game episode (0 GTA IV, 1 TLAD, 2 TBOGT)
+'   vehicle MODEL       a new vehicle with the player as driver
+'   leave               the player leaves his vehicle
+'   ped MODEL X Y Z     a new ped
+'   waypoint X Y Z      the map waypoint
+'   show                the world, the last frame's draws and the natives called since the last show
+' Blank lines and lines starting with # are skipped; each command is echoed as "> command".
+Module Program
+
+    Sub Main()
+        Host.Reset()
+        Dim s As New V_Style()
+        Dim line As String = Console.ReadLine()
+        While line IsNot Nothing
+            line = line.Trim()
+            If line <> "" AndAlso Not line.StartsWith("#") Then
+                Console.WriteLine("> " & line)
+                Try
+                    Run(s, line)
+                Catch ex As Exception
+                    Console.WriteLine("error: " & ex.Message)
+                End Try
+            End If
+            line = Console.ReadLine()
+        End While
+    End Sub
+
+    Private Sub Run(s As V_Style, line As String)
+        Dim parts As String() = line.Split(New Char() {" "c}, 2)
+        Dim rest As String = If(parts.Length > 1, parts(1).Trim(), "")
+        Dim a As String() = rest.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim player As Ped = Game.LocalPlayer.Character
+        Select Case parts(0).ToLowerInvariant()
+            Case "frames"
+                For i As Integer = 1 To Integer.Parse(a(0))
+                    Host.Frame(s)
+                Next
+            Case "hold"
+                Press(rest, True)
+            Case "release"
+                Press(rest, False)
+            Case "mouse"
+                Host.MouseDX = Num(a(0))
+                Host.MouseDY = Num(a(1))
+            Case "console"
+                Host.Console(s, rest)
+            Case "health"
+                player.Health = Integer.Parse(a(0))
+            Case "armor"
+                player.Armor = Integer.Parse(a(0))
+            Case "wanted"
+                Game.LocalPlayer.WantedLevel = Integer.Parse(a(0))
+            Case "pos"
+                If player.CurrentVehicle IsNot Nothing Then player.CurrentVehicle.Position = Vec(a, 0) Else player.Position = Vec(a, 0)
+            Case "velocity"
+                player.Velocity = Vec(a, 0)
+            Case "episode"
+                Game.CurrentEpisode = CType(Integer.Parse(a(0)), GameEpisode)
+            Case "vehicle"
+                Dim v As Vehicle = World.CreateVehicle(New Model(a(0)), player.Position)
+                v.Heading = player.Heading
+                player.Task.WarpIntoVehicle(v, VehicleSeat.Driver)
+            Case "leave"
+                player.Task.LeaveVehicle()
+            Case "ped"
+                World.CreatePed(New Model(a(0)), Vec(a, 1))
+            Case "waypoint"
+                Host.SetWaypoint(Vec(a, 0))
+            Case "show"
+                Show()
+            Case Else
+                Console.WriteLine("unknown command: " & parts(0))
+        End Select
+    End Sub
+
+    ''' <summary>Holds or releases a key or control; names the host does not know are looked up in the script's pad enums.</summary>
+    Private Sub Press(name As String, down As Boolean)
+        If If(down, Host.Hold(name), Host.Release(name)) Then Return
+        Dim app As Reflection.Assembly = GetType(V_Style).Assembly
+        For Each typeName As String In {"XboxDpad", "XboxAnalog", "XboxButton"}
+            Dim t As Type = If(app.GetType(typeName), app.GetType("V_Style+" & typeName))
+            If t IsNot Nothing AndAlso t.IsEnum AndAlso [Enum].GetNames(t).Contains(name, StringComparer.OrdinalIgnoreCase) Then
+                Dim n As Integer = Convert.ToInt32([Enum].Parse(t, name, True))
+                If down Then Host.HoldControl(n) Else Host.ReleaseControl(n)
+                Return
+            End If
+        Next
+        Console.WriteLine("unknown key: " & name)
+    End Sub
+
+    ''' <summary>The world, the last frame's draw lines, then the natives called since the last show (repeats in a row counted).</summary>
+    Private Sub Show()
+        Console.WriteLine(Host.Describe())
+        Console.WriteLine("draws: " & Host.LastDraws.Count)
+        For Each d As String In Host.LastDraws
+            Console.WriteLine("  " & d)
+        Next
+        Console.WriteLine("natives: " & Host.Natives.Count)
+        Dim i As Integer = 0
+        While i < Host.Natives.Count
+            Dim n As Integer = 1
+            While i + n < Host.Natives.Count AndAlso Host.Natives(i + n) = Host.Natives(i)
+                n += 1
+            End While
+            Console.WriteLine("  " & Host.Natives(i) & If(n > 1, " x" & n, ""))
+            i += n
+        End While
+        Host.Natives.Clear()
+    End Sub
+
+    Private Function Num(text As String) As Single
+        Return Single.Parse(text, CultureInfo.InvariantCulture)
+    End Function
+
+    Private Function Vec(a As String(), at As Integer) As Vector3
+        Return New Vector3(Num(a(at)), Num(a(at + 1)), Num(a(at + 2)))
+    End Function
+
+End Module
