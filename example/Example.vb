@@ -12,6 +12,7 @@
 '   leave               the player leaves his vehicle
 '   ped MODEL X Y Z     a new ped
 '   waypoint X Y Z      the map waypoint
+'   arrest 1|0          the game reports the player being arrested, or not
 '   show                the world, the last frame's draws and the natives called since the last show
 ' Blank lines and lines starting with # are skipped; each command is echoed as "> command".
 Module Program
@@ -75,6 +76,8 @@ Module Program
                 World.CreatePed(New Model(a(0)), Vec(a, 1))
             Case "waypoint"
                 Host.SetWaypoint(Vec(a, 0))
+            Case "arrest"
+                Host.Arrested = (a(0) = "1")
             Case "show"
                 Show()
             Case Else
