@@ -67,9 +67,9 @@ Partial Public Class V_Style
                 ' Returning here means no task below is issued while a vehicle entry is under way.
                 If fakePed.isGettingIntoAVehicle Then Exit Sub
                 If (Not Me.b Is Nothing) Then
-                    If Now.Subtract(Me.timeResetBlipFlash).Seconds < 10 Then
+                    If Now.Subtract(Me.timeResetBlipFlash).TotalSeconds < 10 Then
                         If (Now.Subtract(Me.timeResetBlipFlash).Seconds <= 12) Then
-                            Native.Function.Call("FLASH_BLIP", b, False)
+                            Native.Function.Call("FLASH_BLIP", b, True)
                         End If
                     Else
                         Native.Function.Call("FLASH_BLIP", b, False)

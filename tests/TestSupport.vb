@@ -55,3 +55,15 @@ Public Module TestSupport
         Return Host.Natives.Where(Function(n) n.StartsWith(native & "(")).Count()
     End Function
 End Module
+
+Public Module KeyPresses
+    ''' <summary>One press of a key: held over one frame, released over the next.</summary>
+    Public Sub Press(s As V_Style, key As String, Optional times As Integer = 1)
+        For i As Integer = 1 To times
+            Host.Hold(key)
+            Host.Frame(s)
+            Host.Release(key)
+            Host.Frame(s)
+        Next
+    End Sub
+End Module
