@@ -12,6 +12,8 @@
 '   leave               the player leaves his vehicle
 '   ped MODEL X Y Z     a new ped
 '   waypoint X Y Z      the map waypoint
+'   weapon N AMMO CLIP  the player's ammo of weapon number N (total, in clip)
+'   sounds              the script's sound players: when each last started, and each loop's volume
 '   show                the world, the last frame's draws and the natives called since the last show
 ' Blank lines and lines starting with # are skipped; each command is echoed as "> command".
 Module Program
@@ -75,8 +77,13 @@ Module Program
                 World.CreatePed(New Model(a(0)), Vec(a, 1))
             Case "waypoint"
                 Host.SetWaypoint(Vec(a, 0))
+            Case "weapon"
+                player.Weapons(CType(Integer.Parse(a(0)), Weapon)).Ammo = Integer.Parse(a(1))
+                player.Weapons(CType(Integer.Parse(a(0)), Weapon)).AmmoInClip = Integer.Parse(a(2))
             Case "show"
                 Show()
+            Case "sounds"
+                Sounds(s)
             Case Else
                 Console.WriteLine("unknown command: " & parts(0))
         End Select
@@ -115,6 +122,18 @@ Module Program
             i += n
         End While
         Host.Natives.Clear()
+    End Sub
+
+    ''' <summary>There is no sound device here: the players' own fields tell what they did.</summary>
+    Private Sub Sounds(s As V_Style)
+        For Each f As Reflection.FieldInfo In GetType(V_Style).GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            If f.FieldType.Name.StartsWith("NIBSound") Then
+                Dim p As Object = f.GetValue(s)
+                Dim t As DateTime = p.GetType().GetField("timePlayed").GetValue(p)
+                Dim v As Reflection.FieldInfo = p.GetType().GetField("volume")
+                Console.WriteLine($"  {f.Name}: {If(t = Nothing, "never played", "played " & Now.Subtract(t).TotalSeconds.ToString("0.##", CultureInfo.InvariantCulture) & " s ago")}{If(v Is Nothing, "", " volume " & v.GetValue(p))}")
+            End If
+        Next
     End Sub
 
     Private Function Num(text As String) As Single
