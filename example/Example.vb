@@ -7,6 +7,8 @@
 '   console TEXT        a line typed in the game's console
 '   health N · armor N · wanted N · pos X Y Z · velocity X Y Z     set on the player (pos: on his vehicle
 '                       when he sits in one)
+'   weapon N AMMO       give the player weapon number N with AMMO rounds and select it
+'   clothes COMP D      put drawable D on the player's clothes component COMP
 '   episode N           the game episode (0 GTA IV, 1 TLAD, 2 TBOGT)
 '   vehicle MODEL       a new vehicle with the player as driver
 '   leave               the player leaves his vehicle
@@ -63,6 +65,11 @@ Module Program
                 If player.CurrentVehicle IsNot Nothing Then player.CurrentVehicle.Position = Vec(a, 0) Else player.Position = Vec(a, 0)
             Case "velocity"
                 player.Velocity = Vec(a, 0)
+            Case "weapon"
+                player.Weapons(Integer.Parse(a(0))).Ammo = Integer.Parse(a(1))
+                player.Weapons(Integer.Parse(a(0))).Select()
+            Case "clothes"
+                player.Drawable(Integer.Parse(a(0))) = Integer.Parse(a(1))
             Case "episode"
                 Game.CurrentEpisode = CType(Integer.Parse(a(0)), GameEpisode)
             Case "vehicle"
