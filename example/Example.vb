@@ -7,13 +7,14 @@
 '   console TEXT        a line typed in the game's console
 '   health N · armor N · wanted N · pos X Y Z · velocity X Y Z     set on the player (pos: on his vehicle
 '                       when he sits in one)
+'   clothes COMP D      put drawable D on the player's clothes component COMP
 '   episode N           the game episode (0 GTA IV, 1 TLAD, 2 TBOGT)
 '   vehicle MODEL       a new vehicle with the player as driver
 '   leave               the player leaves his vehicle
 '   ped MODEL X Y Z     a new ped
 '   waypoint X Y Z      the map waypoint
 '   arrest 1|0          the game reports the player being arrested, or not
-'   weapon N AMMO CLIP  the player's ammo of weapon number N (total, in clip)
+'   weapon N AMMO [CLIP] the player's ammo of weapon number N (total, in clip)
 '   sounds              the script's sound players: when each last started, and each loop's volume
 '   show                the world, the last frame's draws and the natives called since the last show
 ' Blank lines and lines starting with # are skipped; each command is echoed as "> command".
@@ -66,6 +67,8 @@ Module Program
                 If player.CurrentVehicle IsNot Nothing Then player.CurrentVehicle.Position = Vec(a, 0) Else player.Position = Vec(a, 0)
             Case "velocity"
                 player.Velocity = Vec(a, 0)
+            Case "clothes"
+                player.Drawable(Integer.Parse(a(0))) = Integer.Parse(a(1))
             Case "episode"
                 Game.CurrentEpisode = CType(Integer.Parse(a(0)), GameEpisode)
             Case "vehicle"
@@ -82,7 +85,7 @@ Module Program
                 Host.Arrested = (a(0) = "1")
             Case "weapon"
                 player.Weapons(CType(Integer.Parse(a(0)), Weapon)).Ammo = Integer.Parse(a(1))
-                player.Weapons(CType(Integer.Parse(a(0)), Weapon)).AmmoInClip = Integer.Parse(a(2))
+                If a.Length > 2 Then player.Weapons(CType(Integer.Parse(a(0)), Weapon)).AmmoInClip = Integer.Parse(a(2))
             Case "show"
                 Show()
             Case "sounds"
