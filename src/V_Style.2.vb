@@ -200,7 +200,7 @@ Partial Public Class V_Style
                     If Now.Subtract(nowD).TotalMilliseconds > 2000 Then
                         Exit Sub
                     End If
-                    If Player.Character.Health >= 0 Then
+                    If Player.Character.Health >= 0 AndAlso distAux < 1000.0 Then
                         If Exists(ped) = False Then
                             ' If the target vanished during the dash, the force pushes toward a
                             ' point 4 units straight ahead.
