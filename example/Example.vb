@@ -10,7 +10,10 @@
 '   episode N           the game episode (0 GTA IV, 1 TLAD, 2 TBOGT)
 '   vehicle MODEL       a new vehicle with the player as driver
 '   leave               the player leaves his vehicle
-'   ped MODEL X Y Z     a new ped
+'   ped MODEL X Y Z [N] a new ped (N: pistol ammo, to fight back)
+'   shoot on|off        the player shoots, or stops
+'   melee on|off        the player fights in melee, throwing a jab (on), or stops
+'   kill MODEL          the first living ped of that model dies
 '   waypoint X Y Z      the map waypoint
 '   show                the world, the last frame's draws and the natives called since the last show
 ' Blank lines and lines starting with # are skipped; each command is echoed as "> command".
@@ -72,7 +75,15 @@ Module Program
             Case "leave"
                 player.Task.LeaveVehicle()
             Case "ped"
-                World.CreatePed(New Model(a(0)), Vec(a, 1))
+                Dim p As Ped = World.CreatePed(New Model(a(0)), Vec(a, 1))
+                If a.Length > 4 Then p.Weapons.Glock.Ammo = Integer.Parse(a(4))
+            Case "shoot"
+                player.isShooting = (rest = "on")
+            Case "melee"
+                player.isInMeleeCombat = (rest = "on")
+                If player.isInMeleeCombat Then player.Animation.Play(New AnimationSet("melee_unarmed_base"), "jab", 1, AnimationFlags.None)
+            Case "kill"
+                World.Peds.First(Function(k) k.Model.Name = rest AndAlso k.Health > 0).Health = 0
             Case "waypoint"
                 Host.SetWaypoint(Vec(a, 0))
             Case "show"
