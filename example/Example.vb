@@ -11,7 +11,10 @@
 '   episode N           the game episode (0 GTA IV, 1 TLAD, 2 TBOGT)
 '   vehicle MODEL       a new vehicle with the player as driver
 '   leave               the player leaves his vehicle
-'   ped MODEL X Y Z     a new ped
+'   ped MODEL X Y Z [N] a new ped (N: pistol ammo, to fight back)
+'   shoot on|off        the player shoots, or stops
+'   melee on|off        the player fights in melee, throwing a jab (on), or stops
+'   kill MODEL          the first living ped of that model dies
 '   waypoint X Y Z      the map waypoint
 '   arrest 1|0          the game reports the player being arrested, or not
 '   weapon N AMMO [CLIP] the player's ammo of weapon number N (total, in clip)
@@ -78,7 +81,15 @@ Module Program
             Case "leave"
                 player.Task.LeaveVehicle()
             Case "ped"
-                World.CreatePed(New Model(a(0)), Vec(a, 1))
+                Dim p As Ped = World.CreatePed(New Model(a(0)), Vec(a, 1))
+                If a.Length > 4 Then p.Weapons.Glock.Ammo = Integer.Parse(a(4))
+            Case "shoot"
+                player.isShooting = (rest = "on")
+            Case "melee"
+                player.isInMeleeCombat = (rest = "on")
+                If player.isInMeleeCombat Then player.Animation.Play(New AnimationSet("melee_unarmed_base"), "jab", 1, AnimationFlags.None)
+            Case "kill"
+                World.Peds.First(Function(k) k.Model.Name = rest AndAlso k.Health > 0).Health = 0
             Case "waypoint"
                 Host.SetWaypoint(Vec(a, 0))
             Case "arrest"
