@@ -45,16 +45,16 @@ Partial Public Class V_Style
         End Sub
         Public Sub restoreClothesInfo()
 
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 0, pl_mvar0, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 1, pl_mvar1, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 2, pl_mvar2, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 3, pl_mvar3, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 4, pl_mvar4, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 5, pl_mvar5, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 6, pl_mvar6, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 7, pl_mvar7, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 8, pl_mvar8, 0)
-            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 9, pl_mvar9, 0)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 0, pl_mvar0, pl_tvar0)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 1, pl_mvar1, pl_tvar1)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 2, pl_mvar2, pl_tvar2)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 3, pl_mvar3, pl_tvar3)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 4, pl_mvar4, pl_tvar4)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 5, pl_mvar5, pl_tvar5)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 6, pl_mvar6, pl_tvar6)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 7, pl_mvar7, pl_tvar7)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 8, pl_mvar8, pl_tvar8)
+            [Function].Call("SET_CHAR_COMPONENT_VARIATION", p, 9, pl_mvar9, pl_tvar9)
 
             Dim i As Int16
             ' Props are restored after the components, using the same slots 0 to 8 that were

@@ -75,7 +75,7 @@ Public Class SwitchTests
         Player().Task.WarpIntoVehicle(car, VehicleSeat.Driver)
         Player().Health = 150 : Player().Armor = 50
         Player().Weapons(12).Ammo = 100 : Player().Weapons(12).AmmoInClip = 30 : Player().Weapons(12).Select()
-        Player().Drawable(3) = 2
+        Player().Drawable(3) = 2 : Player().TextureVar(3) = 1
         Switch(s, 20, 0)
         Player().Task.WarpIntoVehicle(car, VehicleSeat.RightFront)
         Player().Health = 120
@@ -86,7 +86,7 @@ Public Class SwitchTests
         Assert.Equal("niko", Player().Model.Name)
         Assert.Same(Player(), car.GetPedOnSeat(VehicleSeat.Driver))
         Assert.Same(GetF(Info("JohnnyInfo"), "fakePed"), car.GetPedOnSeat(VehicleSeat.RightFront))
-        Assert.Equal({150, 50, 100, 30, 2}, {Player().Health, Player().Armor, Player().Weapons(12).Ammo, Player().Weapons(12).AmmoInClip, Player().Drawable(3)})
+        Assert.Equal({150, 50, 100, 30, 2, 1}, {Player().Health, Player().Armor, Player().Weapons(12).Ammo, Player().Weapons(12).AmmoInClip, Player().Drawable(3), Player().TextureVar(3)})
         Assert.True(Player().Weapons.Current = 12)
 
         Switch(s, 20, 0)
