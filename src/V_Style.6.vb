@@ -130,17 +130,7 @@ Partial Public Class V_Style
             Else
                 tInfo.fakePed = createPedAux(tInfo.mModel, tInfo.spawnPoint(0).pos)
                 tInfo.fakePed.Heading = tInfo.spawnPoint(0).heading
-                tInfo.b = tInfo.fakePed.AttachBlip
-                tInfo.b.Name = tInfo.charName
-                If tInfo Is NikoInfo Then
-                    tInfo.b.Color = CType(13, BlipColor)
-                ElseIf tInfo Is LuisInfo Then
-                    tInfo.b.Color = CType(8, BlipColor)
-                Else
-                    tInfo.b.Color = CType(11, BlipColor)
-                End If
-                tInfo.b.Scale = 0.9F
-                tInfo.b.Display = CType(0, BlipDisplay)
+                attachCharBlip(tInfo)
             End If
         Next
 
@@ -221,6 +211,17 @@ Partial Public Class V_Style
         sp.veh_speed = If(inVehicle, 10, 0)
         sp.bCopChasing = copChasing
         info.spawnPoint.Add(sp)
+    End Sub
+
+    ''' <summary>
+    ''' The character's blip on his ped, in his colour (Niko 13, Luis 8, Johnny 11), hidden.
+    ''' </summary>
+    Private Shared Sub attachCharBlip(ByVal tInfo As TPlayerInfo)
+        tInfo.b = tInfo.fakePed.AttachBlip
+        tInfo.b.Name = tInfo.charName
+        tInfo.b.Color = CType(If(tInfo Is NikoInfo, 13, If(tInfo Is LuisInfo, 8, 11)), BlipColor)
+        tInfo.b.Scale = 0.9F
+        tInfo.b.Display = CType(0, BlipDisplay)
     End Sub
 
     Private Shared Function loadTexture(ByVal sFile As String) As Texture

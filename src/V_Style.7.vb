@@ -145,11 +145,7 @@ Partial Public Class V_Style
             C.p = C.fakePed
             C.restoreClothesInfo()
             If Exists(C.car) AndAlso C.tVehicleSeat <> VehicleSeat.None Then secureWarpToVehicle(C.fakePed, C.car, C.tVehicleSeat, True)
-            C.b = C.fakePed.AttachBlip
-            C.b.Name = C.charName
-            C.b.Color = CType(If(C Is NikoInfo, 13, If(C Is LuisInfo, 8, 11)), BlipColor)
-            C.b.Scale = 0.9F
-            C.b.Display = CType(0, BlipDisplay)
+            attachCharBlip(C)
 
             actualInfo = T
             bIsNiko = isNiko()
