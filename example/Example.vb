@@ -10,6 +10,8 @@
 '   clothes COMP D      put drawable D on the player's clothes component COMP
 '   episode N           the game episode (0 GTA IV, 1 TLAD, 2 TBOGT)
 '   vehicle MODEL       a new vehicle with the player as driver
+'   enter               the player gets into the nearest vehicle within 6, heading for the driver's seat:
+'                       he sits if it is free, else he is left entering
 '   leave               the player leaves his vehicle
 '   ped MODEL X Y Z [N] a new ped (N: pistol ammo, to fight back)
 '   shoot on|off        the player shoots, or stops
@@ -78,6 +80,15 @@ Module Program
                 Dim v As Vehicle = World.CreateVehicle(New Model(a(0)), player.Position)
                 v.Heading = player.Heading
                 player.Task.WarpIntoVehicle(v, VehicleSeat.Driver)
+            Case "enter"
+                Dim v As Vehicle = World.Vehicles.Where(Function(k) k.Position.DistanceTo(player.Position) < 6).OrderBy(Function(k) k.Position.DistanceTo(player.Position)).FirstOrDefault()
+                If v Is Nothing Then
+                    Console.WriteLine("no vehicle within 6")
+                ElseIf v.isSeatFree(VehicleSeat.Driver) Then
+                    player.Task.EnterVehicle(v, VehicleSeat.Driver)
+                Else
+                    player.Entering = v
+                End If
             Case "leave"
                 player.Task.LeaveVehicle()
             Case "ped"

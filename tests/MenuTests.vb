@@ -123,13 +123,18 @@ Public Class MenuTests
         Assert.StartsWith("LandHelicopter", luis.LastTask)
     End Sub
 
-    <Fact> Public Sub CoopDrivingSendsTheCompanionDriverToTheWaypointBySpeedOrHeight()
+    <Fact> Public Sub CoopDrivingSeatsThePlayerBesideTheCompanionAndSendsItToTheWaypointBySpeedOrHeight()
         Dim s As V_Style = StartScript()
         Dim luis As Ped = GetF(Info("LuisInfo"), "fakePed")
         For Each model As String In {"sultan", "maverick"}
             Dim v As Vehicle = World.CreateVehicle(New Model(model), Vector3.Zero)
             luis.Task.WarpIntoVehicle(v, VehicleSeat.Driver)
-            Player().Task.WarpIntoVehicle(v, VehicleSeat.RightFront)
+            ' The player trying the driver's seat is sent to the passenger seat.
+            Player().Task.LeaveVehicle()
+            Player().Entering = v
+            SetF(s, "timeSinceInVeh", DateTime.MinValue)
+            Host.Frame(s)
+            Assert.Same(Player(), v.GetPedOnSeat(VehicleSeat.RightFront))
             For Each wp As Vector3 In {New Vector3(500, 0, 0), New Vector3(10, 0, 0)}
                 Host.SetWaypoint(wp)
                 Host.Natives.Clear()

@@ -125,6 +125,7 @@ Namespace GTA
             For Each p As Ped In World.Peds
                 sb.Append($"ped {p.Model.Name}{If(p Is pl.Character, " (player)", "")} {p.Position} heading {Num(p.Heading)} health {p.Health} armor {p.Armor}")
                 If p.mVehicle IsNot Nothing Then sb.Append($" in {p.mVehicle.Model.Name} {CType(Array.IndexOf(p.mVehicle.Seats, p) - 1, VehicleSeat)}")
+                If p.isGettingIntoAVehicle Then sb.Append($" entering {p.Entering.Model.Name}")
                 If p.Velocity <> Vector3.Zero Then sb.Append($" velocity {p.Velocity}")
                 sb.Append($" weapon {p.mWeapon}")
                 For Each w As value.Weapon In p.Weapons.All.Values

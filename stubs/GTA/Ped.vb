@@ -62,9 +62,11 @@ Namespace GTA
                 Return Helper.HeadingToDirection(Heading)
             End Get
         End Property
+        ''' <summary>Stand-in only: the vehicle the ped is getting into while its seat is taken, until a task seats or clears it.</summary>
+        Public Property Entering As Vehicle
         Public ReadOnly Property CurrentVehicle As Vehicle
             Get
-                Return mVehicle
+                Return If(mVehicle, Entering)
             End Get
         End Property
         Public ReadOnly Property isSittingInVehicle As Boolean
@@ -72,8 +74,11 @@ Namespace GTA
                 Return mVehicle IsNot Nothing
             End Get
         End Property
-        ''' <summary>Always False: the stand-in seats at once.</summary>
-        Public ReadOnly isGettingIntoAVehicle As Boolean = False
+        Public ReadOnly Property isGettingIntoAVehicle As Boolean
+            Get
+                Return mVehicle Is Nothing AndAlso Entering IsNot Nothing
+            End Get
+        End Property
         Public ReadOnly Property PedType As PedType
             Get
                 If Model.Name.ToLowerInvariant().Contains("cop") Then Return PedType.Cop
@@ -115,8 +120,9 @@ Namespace GTA
             mDeleted = True
             World.Peds.Remove(Me)
         End Sub
-        ''' <summary>Takes the ped out of its vehicle and puts it 2 to the vehicle's left.</summary>
+        ''' <summary>Ends any entering, takes the ped out of its vehicle and puts it 2 to the vehicle's left.</summary>
         Friend Sub Unseat()
+            Entering = Nothing
             Dim v As Vehicle = mVehicle
             If v Is Nothing Then Return
             v.Seats(Array.IndexOf(v.Seats, Me)) = Nothing
