@@ -10,7 +10,7 @@
 '   clothes COMP D      put drawable D on the player's clothes component COMP
 '   episode N           the game episode (0 GTA IV, 1 TLAD, 2 TBOGT)
 '   vehicle MODEL       a new vehicle with the player as driver
-'   enter               the player gets into the nearest vehicle within 6, heading for the driver's seat:
+'   enter               the player gets into the nearest vehicle within 5, heading for the driver's seat:
 '                       he sits if it is free, else he is left entering
 '   leave               the player leaves his vehicle
 '   ped MODEL X Y Z [N] a new ped (N: pistol ammo, to fight back)
@@ -81,9 +81,9 @@ Module Program
                 v.Heading = player.Heading
                 player.Task.WarpIntoVehicle(v, VehicleSeat.Driver)
             Case "enter"
-                Dim v As Vehicle = World.Vehicles.Where(Function(k) k.Position.DistanceTo(player.Position) < 6).OrderBy(Function(k) k.Position.DistanceTo(player.Position)).FirstOrDefault()
+                Dim v As Vehicle = World.GetVehicles(player.Position, 5).OrderBy(Function(k) k.Position.DistanceTo(player.Position)).FirstOrDefault()
                 If v Is Nothing Then
-                    Console.WriteLine("no vehicle within 6")
+                    Console.WriteLine("no vehicle within 5")
                 ElseIf v.isSeatFree(VehicleSeat.Driver) Then
                     player.Task.EnterVehicle(v, VehicleSeat.Driver)
                 Else
