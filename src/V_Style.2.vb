@@ -636,7 +636,7 @@ Partial Public Class V_Style
 
     Public Shared Sub drawTextWithEffect(ByVal e As GraphicsEventArgs, ByVal text As String, ByVal x As Double, ByVal y As Double)
         ' The dark strip is drawn first and sits 11 units below the text position.
-        e.Graphics.DrawRectangle(CType(840 * myNatives.getHeightCoef(), Single), CType((y + 11) * myNatives.getHeightCoef(), Single), CType(1680 * myNatives.getWidthCoef(), Single), CType(29 * myNatives.getHeightCoef(), Single), Color.FromArgb(100, 0, 0, 0))
+        e.Graphics.DrawRectangle(CType(840 * myNatives.getWidthCoef(), Single), CType((y + 11) * myNatives.getHeightCoef(), Single), CType(1680 * myNatives.getWidthCoef(), Single), CType(29 * myNatives.getHeightCoef(), Single), Color.FromArgb(100, 0, 0, 0))
         ' The blue copy, offset by 2 units, is drawn before the white text so it appears as a
         ' shadow.
         e.Graphics.DrawText(text, CType((x + 2) * myNatives.getWidthCoef(), Single), CType((y + 2) * myNatives.getHeightCoef(), Single), Color.Blue)

@@ -363,6 +363,7 @@ Partial Public Class V_Style
             fakePed.Task.ClearAll()
             msg(charName & ": Ok, wait a sec...", 2000)
             Game.WaitInCurrentScript(1000)
+            Game.FadeScreenOut(1, True)
             Try
                 fakePed.Position = SomeNativeCalls.getStreetPos(p.Position.Around(100), 50)
             Catch
@@ -370,7 +371,6 @@ Partial Public Class V_Style
                 msg("Error", 2000)
                 Return
             End Try
-            Game.FadeScreenOut(1, True)
             Game.WaitInCurrentScript(3000)
 
             bFindHeli = pbFindHeli

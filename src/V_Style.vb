@@ -128,7 +128,7 @@ Partial Public Class V_Style
             abilityBarEndPosBackG = fT + fRange * 1
         End If
 
-        If bDrawScreenFill = True AndAlso Now.Subtract(timeKeepDrawScreenFill).Milliseconds > 50 Then bDrawScreenFill = False
+        If bDrawScreenFill = True AndAlso Now.Subtract(timeKeepDrawScreenFill).TotalMilliseconds > 50 Then bDrawScreenFill = False
 
         playerHealth = Player.Character.Health
 
@@ -159,7 +159,7 @@ Partial Public Class V_Style
             If Player.Character.Velocity.Length() < 2 AndAlso Player.Character.isShooting = False AndAlso Player.Character.isInMeleeCombat = False AndAlso lastHealth <= Player.Character.Health Then
                 If Now.Subtract(timePlayerStopped).TotalSeconds > 3 Then
                     If Player.Character.Health < playerMaxHealth * 0.5 Then
-                        If Now.Subtract(timeHealPlayer).Milliseconds > 300 Then
+                        If Now.Subtract(timeHealPlayer).TotalMilliseconds > 300 Then
                             timeHealPlayer = Now
                             Player.Character.Health = Player.Character.Health + 1
                         End If
@@ -422,7 +422,7 @@ Partial Public Class V_Style
 
         ' Recomputed after the check so that next frame sees this frame's on-foot state.
         bAvoidHelmet = Exists(Player.Character.CurrentVehicle) = False
-        If Player.Character.isSittingInVehicle Then
+        If Player.Character.isSittingInVehicle OrElse Exists(Player.Character.CurrentVehicle) = False Then
             timeSinceInVeh = Now
         End If
 
