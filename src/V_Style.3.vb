@@ -65,7 +65,8 @@ Partial Public Class V_Style
     End Function
 
     ''' <summary>
-    ''' Reuses the first driveable vehicle of the model within 50 units, otherwise creates one.
+    ''' Reuses the first driveable vehicle of the model within 50 units, other than the player's
+    ''' own, otherwise creates one.
     ''' Either way the vehicle is marked required for mission and moved to pos. A vehicle that
     ''' throws while being checked is skipped.
     ''' </summary>
@@ -79,7 +80,7 @@ Partial Public Class V_Style
         Dim nearPed As Ped
         For Each nearCar In World.GetVehicles(pos, 50.0F, mModel)
             Try
-                If nearCar IsNot Nothing Then
+                If nearCar IsNot Nothing AndAlso nearCar <> Game.LocalPlayer.Character.CurrentVehicle Then
                     If GTA.Native.Function.Call(Of Boolean)("is_veh_driveable", nearCar) Then
                         result = nearCar
                         nearCar.isRequiredForMission = True

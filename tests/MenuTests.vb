@@ -81,6 +81,14 @@ Public Class MenuTests
         Assert.Equal(0, luis.Health)
     End Sub
 
+    <Fact> Public Sub ACompanionsCarIsNeverTheOneThePlayerSitsIn()
+        StartScript()
+        Dim mine As Vehicle = World.CreateVehicle(New Model("nrg900"), New Vector3(1000, 1000, 0))
+        Player().Task.WarpIntoVehicle(mine, VehicleSeat.Driver)
+        Assert.NotSame(mine, V_Style.createVehicleAux(New Model("nrg900"), New Vector3(1010, 1000, 0)))
+        Assert.Equal(1000.0F, mine.Position.X)
+    End Sub
+
     <Fact> Public Sub PickMeUpByCarDrivesToThePlayerThenToTheWaypointAndAWreckTurnsIntoFollow()
         Dim s As V_Style = OpenInteraction()
         Press(s, "Down")
