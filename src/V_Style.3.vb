@@ -174,7 +174,7 @@ Partial Public Class V_Style
         Public FinalDestinationPos As Vector3
         Private tmpTargetPed As Ped
         Private tmpCar As Vehicle
-        Private Shared runToLastPos As Vector3
+        Private runToLastPos As Vector3
         ''' <summary>
         ''' If the companion is more than 50 units from the player, it is sent away and replaced by
         ''' a ped near the camera. The companion is then set to follow p, and any ride task is

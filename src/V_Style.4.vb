@@ -21,11 +21,10 @@ Partial Public Class V_Style
 
 
         ''' <summary>
-        ''' Because runToLastPos is Shared, all TPlayerInfo instances use one last target. A new
-        ''' RunTo is issued only when the target is more than 5 units from that shared point, so one
-        ''' companion's order can hold back another's.
+        ''' Each companion keeps its own last target. A new RunTo is issued only when the target is
+        ''' more than 5 units from that point.
         ''' </summary>
-        Public Shared Sub taskPedRunTo(ByVal p As Ped, ByVal pos As Vector3)
+        Public Sub taskPedRunTo(ByVal p As Ped, ByVal pos As Vector3)
             If (pos.DistanceTo(runToLastPos) > 5.0F) Then
                 p.Task.RunTo(pos, False)
                 runToLastPos = pos
@@ -239,7 +238,7 @@ Partial Public Class V_Style
                                 Next
                                 If Me.fakePed.CurrentVehicle Is Nothing Then
                                     If ((destCarPos.DistanceTo(Me.fakePed.Position)) > 50.0) Then
-                                        destCarPos = SomeNativeCalls.convertVec3DegreeToRadian(Me.fakePed.Position.Around(10.0F))
+                                        destCarPos = Me.fakePed.Position.Around(10.0F)
                                     End If
                                     ' tmpCar is created only once and reused on later passes.
                                     If Me.tmpCar Is Nothing Then

@@ -391,10 +391,6 @@ Partial Public Class V_Style
             Loop
         End Sub
 
-        Public Shared Function convertVec3DegreeToRadian(ByVal v As Vector3) As Vector3
-            Return New Vector3(v.X * Math.PI / 180, v.Y * Math.PI / 180, v.Z * Math.PI / 180)
-        End Function
-
         Public Shared Sub playSoundFromPed(ByVal name As String, ByVal p As Ped, ByVal id As Integer)
             [Function].Call("PLAY_SOUND_FROM_PED", id, name, p)
         End Sub

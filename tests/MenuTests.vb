@@ -63,18 +63,32 @@ Public Class MenuTests
         Assert.Contains(luis, CType(GetF(GetType(V_Style), "playerGroup"), Group).Members)
         Assert.StartsWith("RunTo", luis.LastTask)
         Assert.True(CType(GetF(Info("LuisInfo"), "b"), Blip).Flashing)
+        ' A second companion following too runs after the player when he moves.
+        Press(s, "Down", 4)
+        Press(s, "Return")
+        Dim johnny As Ped = GetF(Info("JohnnyInfo"), "fakePed")
+        Dim johnnyTask As String = johnny.LastTask
+        Player().Position = New Vector3(1000, 1030, 0)
+        Dim started As DateTime = Now
+        While Now.Subtract(started).TotalSeconds < 1.2
+            Host.Frame(s)
+        End While
+        Assert.StartsWith("RunTo", johnny.LastTask)
+        Assert.NotEqual(johnnyTask, johnny.LastTask)
 
         Player().Position = New Vector3(1100, 1000, 0)
-        Dim started As DateTime = Now
+        started = Now
         While Now.Subtract(started).TotalSeconds < 3.5
             Host.Frame(s)
         End While
         Assert.NotNull(luis.CurrentVehicle)
+        Assert.True(luis.CurrentVehicle.Position.DistanceTo(Player().Position) < 150)
         Assert.NotEmpty(CallsTo("TASK_CAR_MISSION_COORS_TARGET"))
 
         luis.Task.LeaveVehicleImmediately(luis.CurrentVehicle)
         luis.Position = Player().Position + New Vector3(5, 0, 0)
         luis.Health = 0
+        Press(s, "Up", 4)
         Press(s, "Return")
         Assert.True(Drew("Luis can't help you now"))
         Assert.Same(luis, GetF(Info("LuisInfo"), "fakePed"))
