@@ -132,7 +132,7 @@ Partial Public Class V_Style
         Public veh_heading As Double
         Public veh As Vehicle = Nothing
         Public bCopChasing As Boolean = False
-        Public copChagingPos As Vector3
+        Public copChasingPos As Vector3
 
     End Class
 

@@ -114,12 +114,12 @@ Partial Public Class V_Style
         If bEnableDirectPunchAttack = False Then
             Exit Sub
         End If
-        Dim isWithGun As Boolean = (Player.Character.Weapons.Current = Weapon.Unarmed) OrElse (Player.Character.Weapons.Current = Weapon.Melee_Knife) OrElse (Player.Character.Weapons.Current = Weapon.Episodic_19)
+        Dim isMeleeWeapon As Boolean = (Player.Character.Weapons.Current = Weapon.Unarmed) OrElse (Player.Character.Weapons.Current = Weapon.Melee_Knife) OrElse (Player.Character.Weapons.Current = Weapon.Episodic_19)
         ' The flag holds the state from the previous call (set at the end of this method), so the
         ' dash starts only on the first call after the player enters melee combat, and cannot
         ' restart until combat ends.
         If bPlayerNotInCombat Then
-            If (isWithGun) AndAlso (Player.Character.isInMeleeCombat) Then
+            If (isMeleeWeapon) AndAlso (Player.Character.isInMeleeCombat) Then
                 If (Player.Character.Animation.isPlaying(animSetCombatNormal, "partial_punch_r")) OrElse (Player.Character.Animation.isPlaying(animSetCombatNormal, "jab")) Then
                     Dim finalPos As Vector3
                     Dim i As Ped
@@ -154,8 +154,8 @@ Partial Public Class V_Style
                         pedRagDoll = (ped.isRagdoll OrElse ped.isGettingUp)
                     End If
 
-                    Dim nowD As DateTime
-                    nowD = Now()
+                    Dim timeDashStart As DateTime
+                    timeDashStart = Now()
                     ' The dash ends when the player is within 1.0 of the target, the target no
                     ' longer exists, the player dies, or 2000 ms pass. With no target found the
                     ' dash and the punch are both skipped.
@@ -185,7 +185,7 @@ Partial Public Class V_Style
                         If Player.Character.Health <= 0 Then
                             Exit While
                         End If
-                        If Now.Subtract(nowD).TotalMilliseconds > 2000 Then
+                        If Now.Subtract(timeDashStart).TotalMilliseconds > 2000 Then
                             Exit While
                         End If
                         shouldDrawScreenFillers()
@@ -197,7 +197,7 @@ Partial Public Class V_Style
                     Player.Character.Velocity = Vector3.Zero
                     ' If the dash timed out, the punch is abandoned. Both velocities have already
                     ' been zeroed, so nobody keeps sliding.
-                    If Now.Subtract(nowD).TotalMilliseconds > 2000 Then
+                    If Now.Subtract(timeDashStart).TotalMilliseconds > 2000 Then
                         Exit Sub
                     End If
                     If Player.Character.Health >= 0 AndAlso distAux < 1000.0 Then
@@ -208,21 +208,21 @@ Partial Public Class V_Style
                         End If
                         Player.Character.ApplyForce(finalPos - Player.Character.Position)
 
-                        Dim derp As Boolean
+                        Dim bPunchLanded As Boolean
                         Dim animSetCombatX As AnimationSet
-                        Dim sAnimCominbatX As String
+                        Dim sAnimCombatX As String
                         animSetCombatX = animSetCombat
-                        sAnimCominbatX = sAnimCombat
+                        sAnimCombatX = sAnimCombat
                         If (pedRagDoll) Then
                             animSetCombatX = animSetCombat2
-                            sAnimCominbatX = sAnimCombat2
+                            sAnimCombatX = sAnimCombat2
                         End If
-                        myNatives.securePlayAnim(Player.Character, animSetCombatX, sAnimCominbatX, 8.0, AnimationFlags.Unknown01)
+                        myNatives.securePlayAnim(Player.Character, animSetCombatX, sAnimCombatX, 8.0, AnimationFlags.Unknown01)
 
                         ' The follow-up animation starts at its default speed. Both animations are
                         ' set to 1.5 once they pass 0.4 of their length.
                         If (pedRagDoll = False) Then
-                            myNatives.setAnimSpeed(Player.Character, animSetCombatX.Name, sAnimCominbatX, 1.5)
+                            myNatives.setAnimSpeed(Player.Character, animSetCombatX.Name, sAnimCombatX, 1.5)
                         End If
 
                         If Exists(ped) Then
@@ -234,14 +234,14 @@ Partial Public Class V_Style
                                 ped.PreventRagdoll = True
                             End If
                         End If
-                        derp = False
+                        bPunchLanded = False
                         ' This loop covers only the first half of the animation, and the hit
                         ' window lies inside it.
-                        While (Player.Character.Animation.isPlaying(animSetCombatX, sAnimCominbatX) AndAlso Player.Character.Animation.GetCurrentAnimationTime(animSetCombatX, sAnimCominbatX) < 0.5)
+                        While (Player.Character.Animation.isPlaying(animSetCombatX, sAnimCombatX) AndAlso Player.Character.Animation.GetCurrentAnimationTime(animSetCombatX, sAnimCombatX) < 0.5)
                             Wait(5)
                             shouldDrawScreenFillers()
-                            If Player.Character.Animation.GetCurrentAnimationTime(animSetCombatX, sAnimCominbatX) > 0.4 Then
-                                myNatives.setAnimSpeed(Player.Character, animSetCombatX.Name, sAnimCominbatX, 1.5)
+                            If Player.Character.Animation.GetCurrentAnimationTime(animSetCombatX, sAnimCombatX) > 0.4 Then
+                                myNatives.setAnimSpeed(Player.Character, animSetCombatX.Name, sAnimCombatX, 1.5)
                             End If
                             If Exists(ped) Then
                                 finalPos = ped.Position
@@ -252,17 +252,17 @@ Partial Public Class V_Style
                                     Player.Character.ApplyForce(finalPos - Player.Character.Position)
                                 End If
                             End If
-                            ' Hits can land only after 0.3 of the punch animation. The derp flag
-                            ' limits each punch to damaging at most one ped.
-                            If Player.Character.Animation.GetCurrentAnimationTime(animSetCombatX, sAnimCominbatX) > 0.3 Then
+                            ' Hits can land only after 0.3 of the punch animation. The bPunchLanded
+                            ' flag limits each punch to damaging at most one ped.
+                            If Player.Character.Animation.GetCurrentAnimationTime(animSetCombatX, sAnimCombatX) > 0.3 Then
                                 Player.Character.Heading = Helper.DirectionToHeading(Vector3.Normalize(finalPos - Player.Character.Position))
-                                If derp = False Then
+                                If bPunchLanded = False Then
                                     For Each i In World.GetPeds(Player.Character.Position + Player.Character.Direction, 1.2)
                                         If Exists(i) AndAlso i <> Player.Character AndAlso Not Exists(i.CurrentVehicle) AndAlso i.Health > 0 Then
                                             ' With the follow-up animation used on a ragdolled
                                             ' target, any ped in the sphere is hit. Otherwise the
                                             ' ped must be within 0.75 of the player.
-                                            If (sAnimCominbatX = sAnimCombat2) OrElse i.Position.DistanceTo(Player.Character.Position) <= 0.75 Then
+                                            If (sAnimCombatX = sAnimCombat2) OrElse i.Position.DistanceTo(Player.Character.Position) <= 0.75 Then
                                                 ' Random.Next excludes the upper bound, so damage is
                                                 ' 50 to 109.
                                                 Native.Function.Call("damage_char", i, TRandom.Next(50, 110), 0)
@@ -271,7 +271,7 @@ Partial Public Class V_Style
                                                 i.Euphoria.BeingShot.Start(2000)
                                                 i.ApplyForce(Player.Character.Direction * 3.0F, Vector3.WorldNorth * 0.5F)
                                                 SomeNativeCalls.playSoundFromPed("anim_melee_punch_to_face", Player.Character, -1)
-                                                derp = True
+                                                bPunchLanded = True
                                                 increaseAbility(0.5)
                                                 ' This applies to every ped within 10 units except
                                                 ' mission-required ones. Non-cops holding pistol,
@@ -317,9 +317,9 @@ Partial Public Class V_Style
                         myNatives.scarePeds(Player.Character.Position, 10, 1)
                         ' The animation plays at 0.3 speed for 200 ms before returning to normal,
                         ' which makes the impact pause briefly.
-                        myNatives.setAnimSpeed(Player.Character, animSetCombatX.Name, sAnimCominbatX, 0.3)
+                        myNatives.setAnimSpeed(Player.Character, animSetCombatX.Name, sAnimCombatX, 0.3)
                         waitEx(200)
-                        myNatives.setAnimSpeed(Player.Character, animSetCombatX.Name, sAnimCominbatX, 1.0)
+                        myNatives.setAnimSpeed(Player.Character, animSetCombatX.Name, sAnimCombatX, 1.0)
                     End If
                 End If
             End If

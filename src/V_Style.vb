@@ -263,16 +263,16 @@ Partial Public Class V_Style
                         End If
                     Else
                         Dim tVehicle As Vehicle
-                        Dim mod1 As Short = 0
+                        Dim finalHeight As Short = 0
                         Dim fVec As Vector3
                         Dim fPos As Vector3
                         Dim fPos2 As Vector3
                         Dim fPos3 As Vector3
                         tVehicle = tPed.CurrentVehicle
                         ' Helicopter cruise height is 25 above the highest of three ground samples
-                        ' taken 50, 100 and 200 ahead on the flat heading. mod1 is a Short, so
-                        ' heights become whole numbers.
-                        mod1 = tVehicle.Position.ToGround.Z + 25
+                        ' taken 50, 100 and 200 ahead on the flat heading. finalHeight is a Short,
+                        ' so heights become whole numbers.
+                        finalHeight = tVehicle.Position.ToGround.Z + 25
                         If fT > 20 Then
                             fVec = tVehicle.Direction
                             fVec.Z = 0
@@ -282,18 +282,18 @@ Partial Public Class V_Style
 
                             If fPos.Z > fPos2.Z Then fPos2 = fPos
                             If fPos2.Z > fPos3.Z Then fPos3.Z = fPos2.Z
-                            mod1 = fPos3.Z + 25
+                            finalHeight = fPos3.Z + 25
                             ' heliMinZ rises at once to new clearance but sinks only 0.1 per run
                             ' of this once-a-second block. If ground ahead peaks at 60 the floor
                             ' becomes 85, and after the terrain drops it takes about 10 seconds to
                             ' lose one unit.
-                            If mod1 > heliMinZ Then
-                                heliMinZ = mod1
-                            ElseIf heliMinZ > mod1 Then
+                            If finalHeight > heliMinZ Then
+                                heliMinZ = finalHeight
+                            ElseIf heliMinZ > finalHeight Then
                                 heliMinZ = heliMinZ - 0.1
                             End If
-                            mod1 = Math.Ceiling(heliMinZ)
-                            Native.Function.Call("TASK_HELI_MISSION", tPed, tVehicle, 0, 0, fTarg.X, fTarg.Y, fTarg.Z, 4, 80.0, 10, -1, -1, CInt(mod1))
+                            finalHeight = Math.Ceiling(heliMinZ)
+                            Native.Function.Call("TASK_HELI_MISSION", tPed, tVehicle, 0, 0, fTarg.X, fTarg.Y, fTarg.Z, 4, 80.0, 10, -1, -1, CInt(finalHeight))
                         Else
                             ' Within 20 of the waypoint, a helicopter more than 7 above it is
                             ' pushed down. If it is also over 5 away horizontally, it is nudged
@@ -435,7 +435,7 @@ Partial Public Class V_Style
                 bCancelPlayerCarEntrance = False
                 If Player.Character.CurrentVehicle.GetPedOnSeat(VehicleSeat.Driver) = NikoInfo.fakePed OrElse Player.Character.CurrentVehicle.GetPedOnSeat(VehicleSeat.Driver) = LuisInfo.fakePed OrElse Player.Character.CurrentVehicle.GetPedOnSeat(VehicleSeat.Driver) = JohnnyInfo.fakePed Then
                     Dim tVehicle As Vehicle
-                    Dim aux2 As Date
+                    Dim timeWaitStart As Date
 
                     tVehicle = Player.Character.CurrentVehicle
                     Player.Character.Task.ClearAllImmediately()
@@ -462,10 +462,10 @@ Partial Public Class V_Style
                     ' The rest of this frame waits here, polling every 100 ms until the player
                     ' sits. After 3 s, once slower than 2, the player is warped into any passenger
                     ' seat.
-                    aux2 = Now
+                    timeWaitStart = Now
                     While Player.Character.isSittingInVehicle = False
                         Wait(100)
-                        If Now.Subtract(aux2).TotalMilliseconds > 3000 Then
+                        If Now.Subtract(timeWaitStart).TotalMilliseconds > 3000 Then
                             If Player.Character.Velocity.Length() < 2 Then
                                 Player.Character.Task.WarpIntoVehicle(tVehicle, VehicleSeat.AnyPassenger)
                                 Exit While
