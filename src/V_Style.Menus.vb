@@ -116,9 +116,9 @@ Partial Public Class V_Style
 
         Public Sub Tick(ByVal g As GTA.Graphics)
             If Not bShown Then Return
-            g.DrawText(sTitle, CSng(100 * myNatives.getWidthCoef()), CSng(150 * myNatives.getHeightCoef()), Color.White)
+            g.DrawText(sTitle, 100 * myNatives.getWidthCoef(), 150 * myNatives.getHeightCoef(), Color.White)
             For i As Integer = 0 To captions.Count - 1
-                g.DrawText(If(i = selIndex, "> ", "  ") & captions(i)(), CSng(100 * myNatives.getWidthCoef()), CSng((190 + i * 30) * myNatives.getHeightCoef()), If(i = selIndex, Color.Yellow, Color.White))
+                g.DrawText(If(i = selIndex, "> ", "  ") & captions(i)(), 100 * myNatives.getWidthCoef(), (190 + i * 30) * myNatives.getHeightCoef(), If(i = selIndex, Color.Yellow, Color.White))
             Next
         End Sub
     End Class

@@ -287,8 +287,8 @@ Partial Public Class V_Style
                                                                 p.Task.FleeFromChar(Player.Character)
                                                             End If
                                                         ElseIf myNatives.getWantedLevel() = 0 Then
-                                                            Native.Function.Call("ALTER_WANTED_LEVEL", CType(Player, Player), 1)
-                                                            Native.Function.Call("APPLY_WANTED_LEVEL_CHANGE_NOW", CType(Player, Player))
+                                                            Native.Function.Call("ALTER_WANTED_LEVEL", Player, 1)
+                                                            Native.Function.Call("APPLY_WANTED_LEVEL_CHANGE_NOW", Player)
                                                         End If
                                                     End If
                                                 Next
@@ -395,9 +395,9 @@ Partial Public Class V_Style
     ''' </summary>
     Private Sub drawSpriteAux(ByVal e As GraphicsEventArgs, ByVal tex As Texture, ByVal x As Double, ByVal y As Double, ByVal w As Double, ByVal h As Double, ByVal rot As Double, ByVal col As Color, Optional ByVal square As Boolean = False)
         If square Then
-            e.Graphics.DrawSprite(tex, CType(x * myNatives.getWidthCoef(), Single), CType(y * myNatives.getHeightCoef(), Single), CType(w * myNatives.getWidthCoef(), Single), CType(h * myNatives.getWidthCoef(), Single), CType(rot, Single), col)
+            e.Graphics.DrawSprite(tex, x * myNatives.getWidthCoef(), y * myNatives.getHeightCoef(), w * myNatives.getWidthCoef(), h * myNatives.getWidthCoef(), rot, col)
         Else
-            e.Graphics.DrawSprite(tex, CType(x * myNatives.getWidthCoef(), Single), CType(y * myNatives.getHeightCoef(), Single), CType(w * myNatives.getWidthCoef(), Single), CType(w * myNatives.getHeightCoef(), Single), CType(rot, Single), col)
+            e.Graphics.DrawSprite(tex, x * myNatives.getWidthCoef(), y * myNatives.getHeightCoef(), w * myNatives.getWidthCoef(), w * myNatives.getHeightCoef(), rot, col)
         End If
     End Sub
 
@@ -461,7 +461,7 @@ Partial Public Class V_Style
                 pos1 = radarPosition + pOffset * 99.0F * CSng(myNatives.getWidthCoef())
                 pos4 = radarPosition + pOffset * 102.0F * CSng(myNatives.getWidthCoef())
                 e.Graphics.DrawLine(pos1.X, pos1.Y, pos4.X, pos4.Y, _
-                    CType(5.0 * myNatives.getWidthCoef(), Single), Color.FromArgb(255, 50, 50, 50))
+                    5.0 * myNatives.getWidthCoef(), Color.FromArgb(255, 50, 50, 50))
             End While
 
             angA = -2
@@ -476,7 +476,7 @@ Partial Public Class V_Style
                 pos1 = radarPosition + pOffset * 99.0F * CSng(myNatives.getWidthCoef())
                 pos4 = radarPosition + pOffset * 102.0F * CSng(myNatives.getWidthCoef())
                 e.Graphics.DrawLine(pos1.X, pos1.Y, pos4.X, pos4.Y, _
-                    CType(5.0 * myNatives.getWidthCoef(), Single), Color.Yellow)
+                    5.0 * myNatives.getWidthCoef(), Color.Yellow)
             End While
         End If
 
@@ -488,25 +488,25 @@ Partial Public Class V_Style
             If bDrawHealthBar Then
                 ' The background is drawn first, then the fill, then the damage flash, so each one
                 ' overlays the previous.
-                e.Graphics.DrawLine(CType(healthBarStartPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(healthBarEndPosBackG, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(barHeight, Single), healthBarBackColor)
+                e.Graphics.DrawLine(healthBarStartPos, radarPosition.Y + radarSize.Y * 0.5, healthBarEndPosBackG, radarPosition.Y + radarSize.Y * 0.5, barHeight, healthBarBackColor)
                 If healthBarAlpha > 0 Then
-                    e.Graphics.DrawLine(CType(healthBarStartPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(healthBarEndPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(barHeight, Single), healthBarColor)
+                    e.Graphics.DrawLine(healthBarStartPos, radarPosition.Y + radarSize.Y * 0.5, healthBarEndPos, radarPosition.Y + radarSize.Y * 0.5, barHeight, healthBarColor)
                 End If
                 If barDamageAlpha > 0 Then
                     ' barDamageAmount is used as the x coordinate where the red flash ends,
                     ' starting from the current health end.
-                    e.Graphics.DrawLine(CType(healthBarEndPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(barDamageAmount, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(barHeight, Single), Color.FromArgb(barDamageAlpha, 208, 70, 62))
+                    e.Graphics.DrawLine(healthBarEndPos, radarPosition.Y + radarSize.Y * 0.5, barDamageAmount, radarPosition.Y + radarSize.Y * 0.5, barHeight, Color.FromArgb(barDamageAlpha, 208, 70, 62))
                 End If
             End If
 
             If bDrawArmorBar Then
-                e.Graphics.DrawLine(CType(armorBarStartPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(armorBarEndPosBackG, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(barHeight, Single), Color.FromArgb(255, 21, 56, 73))
-                e.Graphics.DrawLine(CType(armorBarStartPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(armorBarEndPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(barHeight, Single), Color.FromArgb(255, 79, 154, 201))
+                e.Graphics.DrawLine(armorBarStartPos, radarPosition.Y + radarSize.Y * 0.5, armorBarEndPosBackG, radarPosition.Y + radarSize.Y * 0.5, barHeight, Color.FromArgb(255, 21, 56, 73))
+                e.Graphics.DrawLine(armorBarStartPos, radarPosition.Y + radarSize.Y * 0.5, armorBarEndPos, radarPosition.Y + radarSize.Y * 0.5, barHeight, Color.FromArgb(255, 79, 154, 201))
             End If
 
             If bDrawEspecialAbilityBar Then
-                e.Graphics.DrawLine(CType(abilityBarStartPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(abilityBarEndPosBackG, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(barHeight, Single), Color.FromArgb(255, 127, 98, 32))
-                e.Graphics.DrawLine(CType(abilityBarStartPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(abilityBarEndPos, Single), CType(radarPosition.Y + radarSize.Y * 0.5, Single), CType(barHeight, Single), Color.FromArgb(255, 210, 174, 66))
+                e.Graphics.DrawLine(abilityBarStartPos, radarPosition.Y + radarSize.Y * 0.5, abilityBarEndPosBackG, radarPosition.Y + radarSize.Y * 0.5, barHeight, Color.FromArgb(255, 127, 98, 32))
+                e.Graphics.DrawLine(abilityBarStartPos, radarPosition.Y + radarSize.Y * 0.5, abilityBarEndPos, radarPosition.Y + radarSize.Y * 0.5, barHeight, Color.FromArgb(255, 210, 174, 66))
             End If
         End If
 
@@ -524,7 +524,7 @@ Partial Public Class V_Style
                         ' degrees. The parachute icon sits further out, at 325, and only shows
                         ' while one is carried.
                         pos3 = screenCenterPos + Helper.HeadingToDirection(Helper.RadianToDegree(iconB.backg_rotation) - 90.0F) * 325.0F * CSng(myNatives.getWidthCoef())
-                        e.Graphics.DrawSprite(iconB.weaponType(iconB.actualTypeIndex).txt, pos3.X, pos3.Y, CType(256 * myNatives.getWidthCoef() * 0.8, Single), CType(128 * myNatives.getHeightCoef() * 0.8, Single), 0.0F, Color.FromArgb(255, 150, 150, 150))
+                        e.Graphics.DrawSprite(iconB.weaponType(iconB.actualTypeIndex).txt, pos3.X, pos3.Y, 256 * myNatives.getWidthCoef() * 0.8, 128 * myNatives.getHeightCoef() * 0.8, 0.0F, Color.FromArgb(255, 150, 150, 150))
                     End If
                 Else
                     pos3 = screenCenterPos + Helper.HeadingToDirection(Helper.RadianToDegree(iconB.backg_rotation) - 90.0F) * 190.0F * CSng(myNatives.getWidthCoef())
@@ -532,18 +532,18 @@ Partial Public Class V_Style
                     ' it is offset inward.
                     pos2 = screenCenterPos + Helper.HeadingToDirection(Helper.RadianToDegree(iconB.backg_rotation) - 90.0F) * 188.0F * CSng(myNatives.getWidthCoef())
 
-                    e.Graphics.DrawSprite(iconB.txtBackGround, pos3.X, pos3.Y, CType(144 * myNatives.getWidthCoef(), Single), CType(219 * myNatives.getWidthCoef(), Single), CType(iconB.backg_rotation, Single), Color.FromArgb(255, 255, 255, 255))
+                    e.Graphics.DrawSprite(iconB.txtBackGround, pos3.X, pos3.Y, 144 * myNatives.getWidthCoef(), 219 * myNatives.getWidthCoef(), iconB.backg_rotation, Color.FromArgb(255, 255, 255, 255))
 
                     ' An icon counts as selected when the wheel heading is within min_diff of its
                     ' heading. It also counts when its second heading, used only when it is above
                     ' -1, is within min_diff.
                     If (System.Math.Abs(weaponSelHeading - iconB.heading) < iconB.min_diff) OrElse (iconB.heading_aux > -1.0 AndAlso System.Math.Abs(weaponSelHeading - iconB.heading_aux) < iconB.min_diff) Then
                         If iconB.bActualGunType Then
-                            e.Graphics.DrawSprite(txtBackGround_Sel, pos2.X, pos2.Y, CType(144 * myNatives.getWidthCoef(), Single), CType(219 * myNatives.getWidthCoef(), Single), CType(iconB.backg_rotation, Single), Color.FromArgb(255, 255, 255, 255))
+                            e.Graphics.DrawSprite(txtBackGround_Sel, pos2.X, pos2.Y, 144 * myNatives.getWidthCoef(), 219 * myNatives.getWidthCoef(), iconB.backg_rotation, Color.FromArgb(255, 255, 255, 255))
                         End If
-                        e.Graphics.DrawSprite(txtBackGround_actual, pos3.X, pos3.Y, CType(144 * myNatives.getWidthCoef(), Single), CType(219 * myNatives.getWidthCoef(), Single), CType(iconB.backg_rotation, Single))
+                        e.Graphics.DrawSprite(txtBackGround_actual, pos3.X, pos3.Y, 144 * myNatives.getWidthCoef(), 219 * myNatives.getWidthCoef(), iconB.backg_rotation)
 
-                        e.Graphics.DrawSprite(iconB.weaponType(iconB.actualTypeIndex).txt, pos3.X, pos3.Y, CType(256 * myNatives.getWidthCoef(), Single), CType(128 * myNatives.getHeightCoef(), Single), 0.0F)
+                        e.Graphics.DrawSprite(iconB.weaponType(iconB.actualTypeIndex).txt, pos3.X, pos3.Y, 256 * myNatives.getWidthCoef(), 128 * myNatives.getHeightCoef(), 0.0F)
 
                         ' The click sound plays only when the selection moves to a different icon.
                         ' tmpWeaponIcon remembers the last selected icon.
@@ -553,17 +553,17 @@ Partial Public Class V_Style
                         tmpWeaponIcon = iconB
                     Else
                         If iconB.bActualGunType Then
-                            e.Graphics.DrawSprite(txtBackGround_Sel, pos2.X, pos2.Y, CType(144 * myNatives.getWidthCoef(), Single), CType(219 * myNatives.getWidthCoef(), Single), CType(iconB.backg_rotation, Single), Color.FromArgb(255, 255, 255, 255))
+                            e.Graphics.DrawSprite(txtBackGround_Sel, pos2.X, pos2.Y, 144 * myNatives.getWidthCoef(), 219 * myNatives.getWidthCoef(), iconB.backg_rotation, Color.FromArgb(255, 255, 255, 255))
                         End If
-                        e.Graphics.DrawSprite(iconB.weaponType(iconB.actualTypeIndex).txt, pos3.X, pos3.Y, CType(200 * myNatives.getWidthCoef(), Single), CType(100 * myNatives.getHeightCoef(), Single), 0.0F, Color.FromArgb(255, 200, 200, 200))
+                        e.Graphics.DrawSprite(iconB.weaponType(iconB.actualTypeIndex).txt, pos3.X, pos3.Y, 200 * myNatives.getWidthCoef(), 100 * myNatives.getHeightCoef(), 0.0F, Color.FromArgb(255, 200, 200, 200))
                     End If
 
                     If iconB.weaponType(iconB.actualTypeIndex).bShowAmmo AndAlso iconB.weaponType(iconB.actualTypeIndex).bShowAmmoInClip Then
                         ' This shows loaded rounds and spare rounds. For example, 12 in the clip
                         ' with 60 in total shows "12/48".
-                        e.Graphics.DrawText(iconB.weaponType(iconB.actualTypeIndex).ammoInClip & "/" & (iconB.weaponType(iconB.actualTypeIndex).ammo - iconB.weaponType(iconB.actualTypeIndex).ammoInClip), CType(iconB.positionAmmo.X * myNatives.getWidthCoef(), Single), CType(iconB.positionAmmo.Y * myNatives.getHeightCoef(), Single), Color.White, tmpFont)
+                        e.Graphics.DrawText(iconB.weaponType(iconB.actualTypeIndex).ammoInClip & "/" & (iconB.weaponType(iconB.actualTypeIndex).ammo - iconB.weaponType(iconB.actualTypeIndex).ammoInClip), iconB.positionAmmo.X * myNatives.getWidthCoef(), iconB.positionAmmo.Y * myNatives.getHeightCoef(), Color.White, tmpFont)
                     ElseIf iconB.weaponType(iconB.actualTypeIndex).bShowAmmo Then
-                        e.Graphics.DrawText("" & iconB.weaponType(iconB.actualTypeIndex).ammo, CType(iconB.positionAmmo.X * myNatives.getWidthCoef(), Single), CType(iconB.positionAmmo.Y * myNatives.getHeightCoef(), Single), Color.White, tmpFont)
+                        e.Graphics.DrawText("" & iconB.weaponType(iconB.actualTypeIndex).ammo, iconB.positionAmmo.X * myNatives.getWidthCoef(), iconB.positionAmmo.Y * myNatives.getHeightCoef(), Color.White, tmpFont)
                     End If
 
                     If Exists(tmpWeaponIcon) AndAlso iconB.Equals(tmpWeaponIcon) Then
@@ -585,7 +585,7 @@ Partial Public Class V_Style
             mDir = Vector3.Normalize(MouseFake_Pos - screenCenterPos)
             ' The arrow sits 130 units from the centre, pointing toward the simulated cursor.
             pos3 = screenCenterPos + mDir * 130.0F * CSng(myNatives.getHeightCoef())
-            e.Graphics.DrawSprite(txtArrow, pos3.X, CType(pos3.Y - 10.0 * myNatives.getHeightCoef(), Single), CType(32.0 * myNatives.getWidthCoef(), Single), CType(32.0 * myNatives.getHeightCoef(), Single), Helper.DegreeToRadian(Helper.DirectionToHeading(mDir)), Color.White)
+            e.Graphics.DrawSprite(txtArrow, pos3.X, pos3.Y - 10.0 * myNatives.getHeightCoef(), 32.0 * myNatives.getWidthCoef(), 32.0 * myNatives.getHeightCoef(), Helper.DegreeToRadian(Helper.DirectionToHeading(mDir)), Color.White)
         End If
 
         DisplayMessage.Tick(e)
@@ -596,11 +596,11 @@ Partial Public Class V_Style
             End If
 
             If bDrawBustedTxt Then
-                e.Graphics.DrawSprite(txtBusted, CSng(texturesCenterX), CSng(texturesCenterY), CType(700 * myNatives.getWidthCoef(), Single), CType(250 * myNatives.getHeightCoef(), Single), 0.0F)
+                e.Graphics.DrawSprite(txtBusted, texturesCenterX, texturesCenterY, 700 * myNatives.getWidthCoef(), 250 * myNatives.getHeightCoef(), 0.0F)
             End If
 
             If bDrawWastedTxt Then
-                e.Graphics.DrawSprite(txtWasted, CSng(texturesCenterX), CSng(texturesCenterY), CType(700 * myNatives.getWidthCoef(), Single), CType(250 * myNatives.getHeightCoef(), Single), 0.0F)
+                e.Graphics.DrawSprite(txtWasted, texturesCenterX, texturesCenterY, 700 * myNatives.getWidthCoef(), 250 * myNatives.getHeightCoef(), 0.0F)
             End If
         End If
 
@@ -608,27 +608,27 @@ Partial Public Class V_Style
             If bDrawNiko Then
                 ' Every portrait shares the same reference position (1520, 900) and a size of 235,
                 ' so each one replaces the previous.
-                drawSpriteAux(e, NikoSel, CSng(1600 - 80), CSng(900), CSng(235), CSng(235), 0, Color.White, True)
+                drawSpriteAux(e, NikoSel, 1600 - 80, 900, 235, 235, 0, Color.White, True)
             ElseIf bDrawLuis Then
-                drawSpriteAux(e, LuisSel, CSng(1600 - 80), CSng(900), CSng(235), CSng(235), 0, Color.White, True)
+                drawSpriteAux(e, LuisSel, 1600 - 80, 900, 235, 235, 0, Color.White, True)
             ElseIf bDrawJohnny Then
-                drawSpriteAux(e, JohnnySel, CSng(1600 - 80), CSng(900), CSng(235), CSng(235), 0, Color.White, True)
+                drawSpriteAux(e, JohnnySel, 1600 - 80, 900, 235, 235, 0, Color.White, True)
             Else
-                drawSpriteAux(e, MPSel, CSng(1600 - 80), CSng(900), CSng(235), CSng(235), 0, Color.White, True)
+                drawSpriteAux(e, MPSel, 1600 - 80, 900, 235, 235, 0, Color.White, True)
             End If
 
             ' A null actualInfo shows the generic portrait. A non-null value that matches none of
             ' the three characters draws no overlay.
             If actualInfo IsNot Nothing Then
                 If actualInfo.Equals(NikoInfo) Then
-                    drawSpriteAux(e, actual_Niko, CSng(1600 - 80), CSng(900), CSng(235), CSng(235), 0, Color.White, True)
+                    drawSpriteAux(e, actual_Niko, 1600 - 80, 900, 235, 235, 0, Color.White, True)
                 ElseIf actualInfo.Equals(LuisInfo) Then
-                    drawSpriteAux(e, actual_Luis, CSng(1600 - 80), CSng(900), CSng(235), CSng(235), 0, Color.White, True)
+                    drawSpriteAux(e, actual_Luis, 1600 - 80, 900, 235, 235, 0, Color.White, True)
                 ElseIf actualInfo.Equals(JohnnyInfo) Then
-                    drawSpriteAux(e, actual_Johnny, CSng(1600 - 80), CSng(900), CSng(235), CSng(235), 0, Color.White, True)
+                    drawSpriteAux(e, actual_Johnny, 1600 - 80, 900, 235, 235, 0, Color.White, True)
                 End If
             Else
-                drawSpriteAux(e, actual_mp, CSng(1600 - 80), CSng(900), CSng(235), CSng(235), 0, Color.White, True)
+                drawSpriteAux(e, actual_mp, 1600 - 80, 900, 235, 235, 0, Color.White, True)
             End If
         End If
     End Sub
@@ -636,11 +636,11 @@ Partial Public Class V_Style
 
     Public Shared Sub drawTextWithEffect(ByVal e As GraphicsEventArgs, ByVal text As String, ByVal x As Double, ByVal y As Double)
         ' The dark strip is drawn first and sits 11 units below the text position.
-        e.Graphics.DrawRectangle(CType(840 * myNatives.getWidthCoef(), Single), CType((y + 11) * myNatives.getHeightCoef(), Single), CType(1680 * myNatives.getWidthCoef(), Single), CType(29 * myNatives.getHeightCoef(), Single), Color.FromArgb(100, 0, 0, 0))
+        e.Graphics.DrawRectangle(840 * myNatives.getWidthCoef(), (y + 11) * myNatives.getHeightCoef(), 1680 * myNatives.getWidthCoef(), 29 * myNatives.getHeightCoef(), Color.FromArgb(100, 0, 0, 0))
         ' The blue copy, offset by 2 units, is drawn before the white text so it appears as a
         ' shadow.
-        e.Graphics.DrawText(text, CType((x + 2) * myNatives.getWidthCoef(), Single), CType((y + 2) * myNatives.getHeightCoef(), Single), Color.Blue)
-        e.Graphics.DrawText(text, CType(x * myNatives.getWidthCoef(), Single), CType(y * myNatives.getHeightCoef(), Single), Color.White)
+        e.Graphics.DrawText(text, (x + 2) * myNatives.getWidthCoef(), (y + 2) * myNatives.getHeightCoef(), Color.Blue)
+        e.Graphics.DrawText(text, x * myNatives.getWidthCoef(), y * myNatives.getHeightCoef(), Color.White)
     End Sub
 
     ''' <summary>

@@ -47,7 +47,7 @@ Partial Public Class V_Style
             ' The temporary car push lasts 15000 ms from timeTempCarActions. While it lasts,
             ' holding forward adds 0.1 times the vehicle direction every frame. On foot the
             ' exception is swallowed.
-            If Now.Subtract(timeTempCarActions).TotalMilliseconds > ((15000)) Then
+            If Now.Subtract(timeTempCarActions).TotalMilliseconds > 15000 Then
                 bTempCarActions = False
             Else
                 Try
@@ -60,7 +60,7 @@ Partial Public Class V_Style
         End If
 
         If bSquaredMap = True Then
-            barHeight = (10) * myNatives.getHeightCoef()
+            barHeight = 10 * myNatives.getHeightCoef()
             healthBarStartPos = radarPosition.X - radarSize.X * 0.49
             armorBarStartPos = radarPosition.X + radarSize.X * 0.01
             abilityBarStartPos = radarPosition.X + radarSize.X * 0.26
@@ -186,7 +186,7 @@ Partial Public Class V_Style
                     customCam.Direction = myNatives.game_camera().Direction
                     customCam.Position = myNatives.game_camera().Position - customCam.Direction * 0.2
                 End If
-                Native.Function.Call("DRAW_RECT", 0.5, 0.5, 1.0, 1.0, 200, 200, 200, CInt(fragScreenEffectShade))
+                Native.Function.Call("DRAW_RECT", 0.5, 0.5, 1.0, 1.0, 200, 200, 200, fragScreenEffectShade)
             End If
         End If
 
@@ -430,7 +430,7 @@ Partial Public Class V_Style
         ' character ped drives, the player is sent to the first free seat among RightFront,
         ' LeftRear and RightRear. If none is free, other peds within 7 of that vehicle are told to
         ' leave it. bCancelPlayerCarEntrance limits this to once until the player sits or leaves.
-        If Exists(Player.Character.CurrentVehicle) AndAlso Player.Character.isSittingInVehicle = False AndAlso Now.Subtract(timeSinceInVeh).TotalMilliseconds > (5000) Then
+        If Exists(Player.Character.CurrentVehicle) AndAlso Player.Character.isSittingInVehicle = False AndAlso Now.Subtract(timeSinceInVeh).TotalMilliseconds > 5000 Then
             If bCancelPlayerCarEntrance = True Then
                 bCancelPlayerCarEntrance = False
                 If Player.Character.CurrentVehicle.GetPedOnSeat(VehicleSeat.Driver) = NikoInfo.fakePed OrElse Player.Character.CurrentVehicle.GetPedOnSeat(VehicleSeat.Driver) = LuisInfo.fakePed OrElse Player.Character.CurrentVehicle.GetPedOnSeat(VehicleSeat.Driver) = JohnnyInfo.fakePed Then
