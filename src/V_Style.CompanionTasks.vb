@@ -213,7 +213,7 @@ Partial Public Class V_Style
                         JohnnyInfo.b.Color = CType(11, BlipColor)
                     End If
                     b.Scale = 0.9F
-                    b.Display = CType(0, BlipDisplay)
+                    b.Display = BlipDisplay.Hidden
                     bJustCreatedFakePed = True
                 End If
             End If
@@ -342,7 +342,7 @@ Partial Public Class V_Style
                         JohnnyInfo.b.Color = CType(11, BlipColor)
                     End If
                     b.Scale = 0.9F
-                    b.Display = CType(0, BlipDisplay)
+                    b.Display = BlipDisplay.Hidden
                     bJustCreatedFakePed = True
                 End If
             End If
@@ -387,7 +387,7 @@ Partial Public Class V_Style
                         Dim carRidePos As Vector3 = SomeNativeCalls.getStreetPos(fakePed.Position.Around(15), 50)
                         ' The helicopter is placed 50 units above the ground so it starts in the
                         ' air.
-                        carRidePos.Z = World.GetGroundPosition(carRidePos.ToGround(), CType(1, GroundType)).Z + 50
+                        carRidePos.Z = World.GetGroundPosition(carRidePos.ToGround(), GroundType.Closest).Z + 50
                         World.TriggerCollisionsAt(carRidePos)
                         ' Helicopters are always created new, so nearby helicopters are never
                         ' reused.
@@ -422,7 +422,7 @@ Partial Public Class V_Style
                         Dim carRidePos As Vector3 = SomeNativeCalls.getStreetPos(fakePed.Position.Around(10), 50)
                         ' The car is placed 2 units above ground height, so ground at 30.0 gives Z
                         ' = 32.0 and the car does not spawn inside the terrain.
-                        Dim z As Single = World.GetGroundPosition(carRidePos, CType(4, GroundType)).Z
+                        Dim z As Single = World.GetGroundPosition(carRidePos, GroundType.NextBelowCurrent).Z
                         carRidePos.Z = z + 2
                         ' If the street lookup lands more than 100 units away, the ground near the
                         ' companion is used instead.
@@ -442,7 +442,7 @@ Partial Public Class V_Style
                 Else
                     If carRide Is Nothing Then
                         Dim carRidePos As Vector3 = SomeNativeCalls.getStreetPos(fakePed.Position.Around(10), 50)
-                        Dim z As Single = World.GetGroundPosition(carRidePos, CType(4, GroundType)).Z
+                        Dim z As Single = World.GetGroundPosition(carRidePos, GroundType.NextBelowCurrent).Z
                         carRidePos.Z = z + 2
                         If carRidePos.DistanceTo(fakePed.Position) > 100 Then carRidePos = SomeNativeCalls.getGroundPos(fakePed.Position.Around(10), False)
                         World.TriggerCollisionsAt(carRidePos)

@@ -217,7 +217,7 @@ Partial Public Class V_Style
 
         Public Sub New(ByVal pos As Vector3)
 
-            Me.txtBackGround = New Texture(System.IO.File.ReadAllBytes(".\scripts\branelor files\weapon icons\circle_v2.png"))
+            Me.txtBackGround = New Texture(System.IO.File.ReadAllBytes(sFilesPath & "weapon icons\circle_v2.png"))
 
             ' Scales the reference position to the current resolution before anything is derived
             ' from it.

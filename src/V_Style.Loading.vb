@@ -221,7 +221,7 @@ Partial Public Class V_Style
         tInfo.b.Name = tInfo.charName
         tInfo.b.Color = CType(If(tInfo Is NikoInfo, 13, If(tInfo Is LuisInfo, 8, 11)), BlipColor)
         tInfo.b.Scale = 0.9F
-        tInfo.b.Display = CType(0, BlipDisplay)
+        tInfo.b.Display = BlipDisplay.Hidden
     End Sub
 
     Private Shared Function loadTexture(ByVal sFile As String) As Texture
@@ -236,20 +236,20 @@ Partial Public Class V_Style
     ''' The player is a character when he has that character's model, or the episode's own
     ''' model in that character's episode (0 Niko, 1 Johnny, 2 Luis).
     ''' </summary>
-    Private Shared Function isChar(ByVal mModel As Model, ByVal episode As Integer) As Boolean
+    Private Shared Function isChar(ByVal mModel As Model, ByVal episode As GameEpisode) As Boolean
         Return Game.LocalPlayer.Model.Hash = mModel.Hash OrElse (Game.CurrentEpisode = episode AndAlso Game.LocalPlayer.Model.Hash = NormalChar.Hash)
     End Function
 
     Private Shared Function isNiko() As Boolean
-        Return isChar(Niko, 0)
+        Return isChar(Niko, GameEpisode.GTAIV)
     End Function
 
     Private Shared Function isLuis() As Boolean
-        Return isChar(Luis, 2)
+        Return isChar(Luis, GameEpisode.TBOGT)
     End Function
 
     Private Shared Function isJohnny() As Boolean
-        Return isChar(Johnny, 1)
+        Return isChar(Johnny, GameEpisode.TLAD)
     End Function
 
     ''' <summary>

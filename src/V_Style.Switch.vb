@@ -57,7 +57,7 @@ Partial Public Class V_Style
         ElseIf toJohnny Then
             T = JohnnyInfo : mModel = Johnny
         ElseIf toNormal Then
-            T = If(Game.CurrentEpisode = 1, JohnnyInfo, If(Game.CurrentEpisode = 2, LuisInfo, NikoInfo))
+            T = If(Game.CurrentEpisode = GameEpisode.TLAD, JohnnyInfo, If(Game.CurrentEpisode = GameEpisode.TBOGT, LuisInfo, NikoInfo))
             mModel = NormalChar
         Else
             Return

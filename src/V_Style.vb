@@ -315,7 +315,7 @@ Partial Public Class V_Style
             End If
 
             ' Outside episode 0, riding a helicopter or plane guarantees at least one parachute.
-            If Game.CurrentEpisode <> 0 AndAlso Exists(Player.Character.CurrentVehicle) Then
+            If Game.CurrentEpisode <> GameEpisode.GTAIV AndAlso Exists(Player.Character.CurrentVehicle) Then
                 If Player.Character.CurrentVehicle.Model.isHelicopter OrElse Player.Character.CurrentVehicle.Model.isPlane Then
                     playerWasInHeliPlane = True
                     If Player.Character.Weapons(Weapon.Parachute).Ammo <= 0 Then
@@ -529,9 +529,9 @@ Partial Public Class V_Style
             bDrawChars = False
 
             Dim tNiko, tLuis, tJohnny, tNormal As Boolean
-            tNiko = (bDrawNiko = True) AndAlso (Player.Model.Hash <> Niko.Hash) AndAlso ((Game.CurrentEpisode <> 0) OrElse ((Game.CurrentEpisode <> 0) OrElse Player.Model.Hash <> NormalChar.Hash))
-            tLuis = (bDrawLuis = True) AndAlso (Player.Model.Hash <> Luis.Hash) AndAlso ((Game.CurrentEpisode <> 2) OrElse ((Game.CurrentEpisode <> 2) OrElse Player.Model.Hash <> NormalChar.Hash))
-            tJohnny = (bDrawJohnny = True) AndAlso (Player.Model.Hash <> Johnny.Hash) AndAlso ((Game.CurrentEpisode <> 1) OrElse ((Game.CurrentEpisode <> 1) OrElse Player.Model.Hash <> NormalChar.Hash))
+            tNiko = (bDrawNiko = True) AndAlso (Player.Model.Hash <> Niko.Hash) AndAlso ((Game.CurrentEpisode <> GameEpisode.GTAIV) OrElse Player.Model.Hash <> NormalChar.Hash)
+            tLuis = (bDrawLuis = True) AndAlso (Player.Model.Hash <> Luis.Hash) AndAlso ((Game.CurrentEpisode <> GameEpisode.TBOGT) OrElse Player.Model.Hash <> NormalChar.Hash)
+            tJohnny = (bDrawJohnny = True) AndAlso (Player.Model.Hash <> Johnny.Hash) AndAlso ((Game.CurrentEpisode <> GameEpisode.TLAD) OrElse Player.Model.Hash <> NormalChar.Hash)
             ' With no character highlighted, tNormal asks switchChar for the normal character.
             tNormal = (bDrawNiko = False AndAlso bDrawLuis = False AndAlso bDrawJohnny = False)
 
